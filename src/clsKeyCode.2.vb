@@ -89,8 +89,8 @@ Partial Public Class clsKeyCode
                 Return False
             End If
         End If
-        If ds.Tables(3)(0)(0) > NumTerminal Then
-            szErr = "Error: License is " & NumTerminal & " Terminal. Current have " & ds.Tables(3)(0)(0) & " Terminal."
+        If ds.Tables(3).Rows(0)(0) > NumTerminal Then
+            szErr = "Error: License is " & NumTerminal & " Terminal. Current have " & ds.Tables(3).Rows(0)(0) & " Terminal."
             Return False
         End If
 
@@ -269,7 +269,7 @@ Partial Public Class clsKeyCode
         Dim tbTemp As New DataTable
         Call mdSQLFillData(szSQL, tbTemp, Nothing)
 
-        If mdVal(tbTemp(0)(0)) > 300 Then Return True
+        If mdVal(tbTemp.Rows(0)(0)) > 300 Then Return True
         Return False
     End Function
 

@@ -1,5 +1,13 @@
 Module mdSqlComm
 
+    ''' <summary>
+    ''' The SQL Server connection string, from the SQLConnectString setting. Unset, it points at
+    ''' this machine's server on port 1433.
+    ''' </summary>
+    Public Function mdGetSQLConnectString() As String
+        Return mdRegGetLocalMachineString("SQLConnectString", "Data Source=127.0.0.1,1433;Initial Catalog=RegisterKey;User ID=sa;Password=")
+    End Function
+
     Public Function mdGetSQLConn() As SqlClient.SqlConnection
 
         Return Conn

@@ -278,6 +278,12 @@ Module mdUtil
     End Function
 
     Sub mdWait(Optional ByVal bWait As Boolean = True)
+        If bWait Then
+            lWaitCursorCnt += 1
+        ElseIf lWaitCursorCnt > 0 Then
+            lWaitCursorCnt -= 1
+        End If
+        Cursor.Current = If(mdIsWait(), Cursors.WaitCursor, Cursors.Default)
     End Sub
     Sub mdWaitReset()
     End Sub
