@@ -175,6 +175,7 @@ Partial Class frmMain
         '
         Me.txtAddress.Location = New System.Drawing.Point(134, 46)
         Me.txtAddress.Multiline = True
+        Me.txtAddress.AcceptsReturn = True
         Me.txtAddress.Name = "txtAddress"
         Me.txtAddress.Size = New System.Drawing.Size(290, 60)
         Me.txtAddress.TabIndex = 3

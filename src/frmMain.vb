@@ -25,10 +25,12 @@ Public Class frmMain
     End Sub
 
     Private Sub btnGenerate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnGenerate.Click
-        ' The address text is built as IsRegMatch builds it from TCompany's cmpName and cmpFullAddr.
-        Dim szAddr As String = clsKeyCode.GetCompanyAddrLicenceName(txtShopName.Text.ToLower.Trim & txtAddress.Text.ToLower.Trim)
-        txtCode.Text = clsKeyCode.Encrypt_mPosCode(szAddr, nudLicenseType.Value, nudNumTerminal.Value, nudNumMobile.Value,
-                                                   chkTry.Checked, dtpExpDate.Value, cboStartupType.SelectedItem, nudModuleType.Value,
+        ' The address text is built as IsRegMatch builds it from TCompany's cmpName and cmpFullAddr,
+        ' whose lines end with vbCrLf whatever line ends the box gives.
+        Dim szAddr As String = clsKeyCode.GetCompanyAddrLicenceName(txtShopName.Text.ToLower.Trim & Join(txtAddress.Lines, vbCrLf).ToLower.Trim)
+        ' Each number is taken as its box shows it: typed text may not have reached Value yet.
+        txtCode.Text = clsKeyCode.Encrypt_mPosCode(szAddr, Val(nudLicenseType.Text), Val(nudNumTerminal.Text), Val(nudNumMobile.Text),
+                                                   chkTry.Checked, dtpExpDate.Value, cboStartupType.SelectedItem, Val(nudModuleType.Text),
                                                    txtComName.Text, txtEOrderMchtCode.Text)
     End Sub
 

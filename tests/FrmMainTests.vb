@@ -20,7 +20,8 @@ Public Class FrmMainTests
         End Using
     End Sub
 
-    ' J4: Generate gives a code that Decrypt_mPosCode reads back field by field.
+    ' J4: Generate gives a code that Decrypt_mPosCode reads back field by field, the numbers as
+    ' typed and the address lines as they end under Mono.
     <Fact>
     Public Sub GenerateGivesACodeThatDecryptsToTheFields()
         Using frm As New frmMain
@@ -32,7 +33,7 @@ Public Class FrmMainTests
             Dim bTry As Boolean, dtExp As Date, nStartup As enumStartUpType
             Assert.True(clsKeyCode.Decrypt_mPosCode(szCode, nVer, szAddr, nLicType, nTerminal, nMobile, bTry, dtExp, nStartup, nModule, szComName, szMcht))
             Assert.Equal(3, nVer)
-            Assert.Equal("kedaimaju12jalansatukualalumpur", szAddr)
+            Assert.Equal(clsKeyCode.GetCompanyAddrLicenceName(SHOP & SHOP_ADDR), szAddr)
             Assert.Equal({2, 3, 4, 5}, {nLicType, nTerminal, nMobile, nModule})
             Assert.True(bTry)
             Assert.Equal(New Date(2027, 6, 30), dtExp)
@@ -44,12 +45,12 @@ Public Class FrmMainTests
 
     Private Function Generate(ByVal frm As frmMain) As String
         Ctl(Of TextBox)(frm, "txtShopName").Text = SHOP
-        Ctl(Of TextBox)(frm, "txtAddress").Text = SHOP_ADDR
+        Ctl(Of TextBox)(frm, "txtAddress").Text = SHOP_ADDR.Replace(vbCrLf, vbLf)
         Ctl(Of TextBox)(frm, "txtComName").Text = SHOP_COMPANY
-        Ctl(Of NumericUpDown)(frm, "nudLicenseType").Value = 2
-        Ctl(Of NumericUpDown)(frm, "nudNumTerminal").Value = 3
-        Ctl(Of NumericUpDown)(frm, "nudNumMobile").Value = 4
-        Ctl(Of NumericUpDown)(frm, "nudModuleType").Value = 5
+        Ctl(Of NumericUpDown)(frm, "nudLicenseType").Text = "2"
+        Ctl(Of NumericUpDown)(frm, "nudNumTerminal").Text = "3"
+        Ctl(Of NumericUpDown)(frm, "nudNumMobile").Text = "4"
+        Ctl(Of NumericUpDown)(frm, "nudModuleType").Text = "5"
         Ctl(Of CheckBox)(frm, "chkTry").Checked = True
         Ctl(Of DateTimePicker)(frm, "dtpExpDate").Value = New Date(2027, 6, 30)
         Ctl(Of ComboBox)(frm, "cboStartupType").SelectedItem = enumStartUpType.POS_Retail
