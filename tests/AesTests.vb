@@ -1,6 +1,6 @@
 Public Class AesTests
 
-    ' J7: a QR code carries its text back, and AES_IsValid_QRCode tells it from other text.
+    ' A QR code carries its text back, and AES_IsValid_QRCode tells it from other text.
     <Fact>
     Public Sub QRCodeCarriesItsText()
         Dim szCode As String = clsAESEncrypt.AES_Encrypt_QRCode("Table 12, order 4471")
@@ -9,7 +9,7 @@ Public Class AesTests
         Assert.False(clsAESEncrypt.AES_IsValid_QRCode("Table 12, order 4471"))
     End Sub
 
-    ' J7: the mPos cipher carries its text back; an "A#" code or text that is no cipher gives "".
+    ' The mPos cipher carries its text back; an "A#" code or text that is no cipher gives "".
     <Fact>
     Public Sub MPosCipherCarriesItsText()
         Dim szCode As String = clsAESEncrypt.AES_Encrypt_mPos("Kedai Maju é")

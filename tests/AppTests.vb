@@ -2,7 +2,7 @@ Imports Microsoft.VisualBasic.ApplicationServices
 
 Public Class AppTests
 
-    ' J1: My.Application opens frmMain, and an exception that a UI event leaves unhandled is
+    ' My.Application opens frmMain, and an exception that a UI event leaves unhandled is
     ' logged in WorkFolder and shown.
     <Fact>
     Public Sub StartOpensMainWindowAndHandlesUiExceptions()

@@ -6,7 +6,7 @@ Public Class CommonTests
         Return IO.File.ReadAllText(IO.Path.Combine(szDir, szFile))
     End Function
 
-    ' J11: logs and work files land in the WorkFolder setting's folder.
+    ' Logs and work files land in the WorkFolder setting's folder.
     <Fact>
     Public Sub LogsLandInTheWorkFolder()
         Dim szDir As String = NewWorkFolder()
@@ -32,7 +32,7 @@ Public Class CommonTests
         Assert.Matches("^" & Text.RegularExpressions.Regex.Escape(szDir & "\~t") & "[0-9A-F]+\.tmp$", clsCommon.GetTmpFileName())
     End Sub
 
-    ' J11: without WorkFolder nothing is logged, and GetTmpFolder throws.
+    ' Without WorkFolder nothing is logged, and GetTmpFolder throws.
     <Fact>
     Public Sub WithoutWorkFolderNothingIsLogged()
         Dim szDir As String = NewWorkFolder()
@@ -44,7 +44,7 @@ Public Class CommonTests
         Assert.Equal("WorkFolder registry not set", Assert.Throws(Of Exception)(Sub() clsCommon.GetTmpFolder()).Message)
     End Sub
 
-    ' J11: type.dat with "2" picks mPoint; any other content or none picks mPos.
+    ' A type.dat with "2" picks mPoint; any other content or none picks mPos.
     <Fact>
     Public Sub TypeDatPicksTheProduct()
         Dim szCwd As String = Environment.CurrentDirectory
@@ -62,7 +62,7 @@ Public Class CommonTests
         End Try
     End Sub
 
-    ' J12: PostRequest sends its body as UTF-8 JSON and GetRequest fetches; both give the answer.
+    ' PostRequest sends its body as UTF-8 JSON and GetRequest fetches; both give the answer.
     <Fact>
     Public Sub HttpRequestsReachTheServer()
         Dim szUrl As String = "http://127.0.0.1:" & FreePort() & "/api/"
@@ -89,7 +89,7 @@ Public Class CommonTests
         End Using
     End Sub
 
-    ' J12: a failed request is logged and rethrown; no answer from the check's URL means False.
+    ' A failed request is logged and rethrown; no answer from the check's URL means False.
     <Fact>
     Public Sub FailedRequestsAreLoggedAndRethrown()
         Dim szDir As String = NewWorkFolder()
@@ -109,7 +109,7 @@ Public Class CommonTests
         listener.Stop()
     End Function
 
-    ' J13: the data helpers do as their comments say.
+    ' The data helpers do as their comments say.
     <Fact>
     Public Sub DataHelpers()
         Assert.Null(clsCommon.ByteArrayToString(New Byte() {}))
@@ -126,7 +126,7 @@ Public Class CommonTests
         Assert.Equal("1.0.0.0", clsCommon.mdGetVersion())
     End Sub
 
-    ' J14: a missing dBase file gives Nothing.
+    ' A missing dBase file gives Nothing.
     <Fact>
     Public Sub ReadDdfFileOfAMissingFileGivesNothing()
         Assert.Null(clsCommon.ReadDdfFile(IO.Path.Combine(NewWorkFolder(), "TITEM.DBF")))

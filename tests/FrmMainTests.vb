@@ -1,6 +1,6 @@
 Public Class FrmMainTests
 
-    ' J2: the seeded user logs on and the window opens up; a wrong or empty password is refused.
+    ' The seeded user logs on and the window opens up; a wrong or empty password is refused.
     <Fact>
     Public Sub LogonOpensTheWindowAndRefusesWrongPasswords()
         Using frm As New frmMain
@@ -20,7 +20,7 @@ Public Class FrmMainTests
         End Using
     End Sub
 
-    ' J4: Generate gives a code that Decrypt_mPosCode reads back field by field, the numbers as
+    ' Generate gives a code that Decrypt_mPosCode reads back field by field, the numbers as
     ' typed and the address lines as they end under Mono.
     <Fact>
     Public Sub GenerateGivesACodeThatDecryptsToTheFields()
@@ -77,7 +77,7 @@ Public Class FrmMainTests
         Return messages
     End Function
 
-    ' J3: an empty or mismatched password is refused with its message; the placeholder saves
+    ' An empty or mismatched password is refused with its message; the placeholder saves
     ' nothing; a new password is saved, and logon then takes it and refuses the old one.
     <Fact>
     Public Sub ChangePasswordSavesOnlyAValidNewPassword()
@@ -103,7 +103,7 @@ Public Class FrmMainTests
         End Using
     End Sub
 
-    ' J5: Send mails the code to the SMTP server.
+    ' Send mails the code to the SMTP server.
     <Fact>
     Public Sub SendMailsTheCode()
         Dim szMaildir As String = IO.Path.Combine(Environment.GetEnvironmentVariable("MAILDIR"), "new")

@@ -1,6 +1,6 @@
 Public Class KeyCodeTests
 
-    ' J6: a registration code is "A#" and six characters, the same for the same name whatever its
+    ' A registration code is "A#" and six characters, the same for the same name whatever its
     ' case, spaces and punctuation, and "" for no name or the test company.
     <Fact>
     Public Sub CompanyRegCodeDependsOnTheNameAlone()
@@ -12,7 +12,7 @@ Public Class KeyCodeTests
         Assert.Equal("", clsKeyCode.GetCompanyRegCode("Test Company"))
     End Sub
 
-    ' J6: a trial code is "A#" and letters of its own alphabet, and changes with the date and name.
+    ' A trial code is "A#" and letters of its own alphabet, and changes with the date and name.
     <Fact>
     Public Sub TryDateCodeFollowsDateAndName()
         Dim dt As New Date(2027, 1, 6)
@@ -25,7 +25,7 @@ Public Class KeyCodeTests
         Assert.Equal("Maju", clsKeyCode.Data_Hex_Asc("4D616A75"))
     End Sub
 
-    ' J4: Decrypt_mPosCode reads the version 1, 2 and 3 layouts, and refuses other text.
+    ' Decrypt_mPosCode reads the version 1, 2 and 3 layouts, and refuses other text.
     <Fact>
     Public Sub DecryptReadsEachCodeLayout()
         Dim nVer, nLicType, nTerminal, nMobile, nModule As Integer
@@ -54,7 +54,7 @@ Public Class KeyCodeTests
         Assert.False(clsKeyCode.Decrypt_mPosCode("A#9FC5RD", nVer, szAddr, nLicType, nTerminal, nMobile, bTry, dtExp, nStartup, nModule, szComName, szMcht))
     End Sub
 
-    ' J9: the two directions of EncryptKeyCode undo each other; a wrong key code is refused.
+    ' The two directions of EncryptKeyCode undo each other; a wrong key code is refused.
     <Fact>
     Public Sub KeyCodeIsCheckedAgainstTheDatabase()
         Dim szKey As String = "Kedai 12"
@@ -66,7 +66,7 @@ Public Class KeyCodeTests
         Assert.False(clsKeyCode.IsKeyCodeValid("Kedai 12", ""))
     End Sub
 
-    ' J9: GetCompName gives TCompany's cmpName, and "" with no company.
+    ' GetCompName gives TCompany's cmpName, and "" with no company.
     <Fact>
     Public Sub CompNameComesFromTCompany()
         Assert.Equal("", clsKeyCode.GetCompName())
@@ -85,7 +85,7 @@ Public Class KeyCodeTests
                                            1, 2, 2, True, Today.AddDays(-1), enumStartUpType.POS_Retail, 0, SHOP_COMPANY, "")
     End Function
 
-    ' J8: without a company there is no licence; without a code of its own the company runs as a
+    ' Without a company there is no licence; without a code of its own the company runs as a
     ' trial with TCommon's startup and module settings, until it has over 300 transactions.
     <Fact>
     Public Sub UnregisteredCompanyRunsAsTrial()
@@ -111,7 +111,7 @@ Public Class KeyCodeTests
             End Sub)
     End Sub
 
-    ' J8: an expired trial code of the company's own is refused; GetRegExpDate tells trial and date.
+    ' An expired trial code of the company's own is refused; GetRegExpDate tells trial and date.
     <Fact>
     Public Sub ExpiredTrialCodeIsRefused()
         WithCompany(

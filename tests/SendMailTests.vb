@@ -12,7 +12,7 @@ Public Class SendMailTests
         Return sw.ToString
     End Function
 
-    ' J5: too few arguments print the usage; a malformed address prints the error.
+    ' Too few arguments print the usage; a malformed address prints the error.
     <Fact>
     Public Sub BadArgumentsPrintUsageOrError()
         Assert.StartsWith("Usage SendMail.exe <to> <from> <subject> <body>", Output({"customer@shop.example", "staff@registerkey.example"}))

@@ -1,6 +1,6 @@
 Public Class SqlConnTests
 
-    ' J10: clsSQLConn runs statements, fills tables and reads values against the database.
+    ' clsSQLConn runs statements, fills tables and reads values against the database.
     <Fact>
     Public Sub RunsStatementsAgainstTheDatabase()
         Using conn As New clsSQLConn(ConnString())
@@ -20,7 +20,7 @@ Public Class SqlConnTests
         End Using
     End Sub
 
-    ' J10: a bad statement raises from each call.
+    ' A bad statement raises from each call.
     <Fact>
     Public Sub BadStatementRaises()
         Using conn As New clsSQLConn(ConnString())
@@ -31,7 +31,7 @@ Public Class SqlConnTests
         End Using
     End Sub
 
-    ' J10: IsConnOK is True where the server answers and False where nothing listens.
+    ' IsConnOK is True where the server answers and False where nothing listens.
     <Fact>
     Public Sub IsConnOKTellsWhetherTheServerAnswers()
         Using conn As New clsSQLConn(ConnString())
