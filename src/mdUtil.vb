@@ -172,7 +172,7 @@ Module mdUtil
             Case VariantType.Long
                 Return CLng(Value)
             Case VariantType.Short
-                Return 0
+                Return CLng(Value)
             Case VariantType.Object
                 Return 0
             Case VariantType.Single
@@ -181,6 +181,7 @@ Module mdUtil
                 If Value.Length = 0 Then Return 0
                 Dim str As String = CStr(Value)
                 subGetVal(str)
+                If str = "" Then str = "0"
                 ' CLng rounds to the nearest whole number with ties to even, so "2.5" gives 2.
                 Return CLng(str)
             Case VariantType.Integer
@@ -213,7 +214,7 @@ Module mdUtil
             Case VariantType.Long
                 Return CDbl(Value)
             Case VariantType.Short
-                Return 0
+                Return CDbl(Value)
             Case VariantType.Object
                 Return 0
             Case VariantType.Single
@@ -312,6 +313,8 @@ Module mdUtil
                     mdGetLineStr = szStr
                 End If
             Case Else
+                ' With no line break there is only one line, which is also the last.
+                If InStr(szStr, vbCr) = 0 Then Return szStr
                 For lLoop1 = 1 To lNum
                     iCnt1 = iCnt2
                     iCnt2 = iCnt2 + 1

@@ -102,13 +102,6 @@ Public Class CommonTests
         Assert.False(clsCommon.CheckForInternetConnection())
     End Sub
 
-    Private Shared Function FreePort() As Integer
-        Dim listener As New Sockets.TcpListener(IPAddress.Loopback, 0)
-        listener.Start()
-        FreePort = CType(listener.LocalEndpoint, IPEndPoint).Port
-        listener.Stop()
-    End Function
-
     ' The data helpers do as their comments say.
     <Fact>
     Public Sub DataHelpers()
@@ -124,6 +117,17 @@ Public Class CommonTests
         Assert.Equal("cmpName,cmpActComName", clsCommon.GetColumnString(dt, New List(Of String) From {"cmpFullAddr", "CMPNAME"}))
         Assert.Equal("", clsCommon.GetColumnString(dt, New List(Of String) From {"cmpName", "cmpFullAddr", "cmpActComName"}))
         Assert.Equal("1.0.0.0", clsCommon.mdGetVersion())
+    End Sub
+
+    ' mdLong and mdVal read 16-bit numbers and text without digits; a string without line breaks
+    ' is its own line 2.
+    <Fact>
+    Public Sub NumberAndLineHelpers()
+        Assert.Equal(7L, mdLong(CShort(7)))
+        Assert.Equal(7.0, mdVal(CShort(7)))
+        Assert.Equal(0L, mdLong("none"))
+        Assert.Equal("cd", mdGetLineStr("ab" & vbCrLf & "cd", 2))
+        Assert.Equal("abcd", mdGetLineStr("abcd", 2))
     End Sub
 
     ' A missing dBase file gives Nothing.

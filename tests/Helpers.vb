@@ -76,6 +76,14 @@ End Module
 
 Module Db
 
+    ' A port of this machine on which nothing listens.
+    Function FreePort() As Integer
+        Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        listener.Start()
+        FreePort = CType(listener.LocalEndpoint, Net.IPEndPoint).Port
+        listener.Stop()
+    End Function
+
     Function ConnString() As String
         Return CStr(GetType(clsKeyCode).Assembly.GetType("RegisterKey.mdSqlComm").GetMethod("mdGetSQLConnectString").Invoke(Nothing, Nothing))
     End Function
