@@ -148,7 +148,7 @@ Public Class clsSQLConn : Implements IDisposable
             CloseConnection()
             Return b
         Catch ex As Exception
-            clsCommon.LogException("SQL: " & _Cmd.CommandText, ex)
+            clsCommon.LogException("SQL: " & If(_Cmd Is Nothing, "", _Cmd.CommandText), ex)
             Throw New Exception("FillData", ex)
         End Try
     End Function
@@ -200,7 +200,7 @@ Public Class clsSQLConn : Implements IDisposable
             Return ExecuteScalar
 
         Catch ex As Exception
-            clsCommon.LogException("SQL: " & _Cmd.CommandText, ex)
+            clsCommon.LogException("SQL: " & If(_Cmd Is Nothing, "", _Cmd.CommandText), ex)
             Throw New Exception("ExecuteScalar", ex)
         End Try
     End Function
@@ -424,6 +424,7 @@ Friend Module mdDBUtil
 
 
             Case VariantType.Integer, VariantType.Short, VariantType.Single, VariantType.Long, VariantType.Double, VariantType.Decimal, VariantType.Byte
+                Value = Convert.ToString(Value, Globalization.CultureInfo.InvariantCulture)
                 sqlValue = sqlValue & Value
                 If sqlSet <> "|" Then
                     sqlSet = sqlSet & "" & szField & "=" & Value
@@ -505,6 +506,7 @@ Friend Module mdDBUtil
 
 
             Case VariantType.Integer, VariantType.Short, VariantType.Decimal, VariantType.Single, VariantType.Double, VariantType.Byte, VariantType.Long
+                Value = Convert.ToString(Value, Globalization.CultureInfo.InvariantCulture)
                 sqlValue = sqlValue.Append(Value)
                 If sqlSet IsNot Nothing Then
                     sqlSet.Append(szField + "=" & Value)

@@ -31,17 +31,39 @@ Public Class SqlConnTests
         End Using
     End Sub
 
+    ' A server that does not answer is reported as the failure to connect.
+    <Fact>
+    Public Sub FailedConnectionIsReported()
+        Using conn As New clsSQLConn("Data Source=127.0.0.1," & FreePort() & ";User ID=sa;Password=") With {._nConnTimeOut = 1}
+            Assert.Equal("SQLOpenConnection", Assert.Throws(Of Exception)(Sub() conn.FillData("SELECT 1", New DataTable)).InnerException.Message)
+            Assert.Equal("SQLOpenConnection", Assert.Throws(Of Exception)(Sub() conn.ExecuteScalar("SELECT 1")).InnerException.Message)
+        End Using
+    End Sub
+
+    ' Numbers go into SQL with a decimal point whatever the culture.
+    <Fact>
+    Public Sub NumbersGoIntoSqlWithADecimalPoint()
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Dim szField As String = "", szValue As String = "", szSet As String = ""
+            mdDBInstString(szField, szValue, "Price", 1.5, szSet)
+            Assert.Equal("1.5 Price=1.5", szValue & " " & szSet)
+            Dim sbField As New Text.StringBuilder, sbValue As New Text.StringBuilder, sbSet As New Text.StringBuilder
+            mdDBInstString(sbField, sbValue, "Price", 2.5D, sbSet)
+            Assert.Equal("2.5 Price=2.5", sbValue.ToString & " " & sbSet.ToString)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
+
     ' IsConnOK is True where the server answers and False where nothing listens.
     <Fact>
     Public Sub IsConnOKTellsWhetherTheServerAnswers()
         Using conn As New clsSQLConn(ConnString())
             Assert.True(conn.IsConnOK())
         End Using
-        Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        listener.Start()
-        Dim nPort As Integer = CType(listener.LocalEndpoint, Net.IPEndPoint).Port
-        listener.Stop()
-        Using conn As New clsSQLConn("Data Source=127.0.0.1," & nPort & ";User ID=sa;Password=")
+        Using conn As New clsSQLConn("Data Source=127.0.0.1," & FreePort() & ";User ID=sa;Password=")
             Assert.False(conn.IsConnOK())
         End Using
     End Sub
