@@ -46,6 +46,9 @@ Public Class dlgChangePassword
             ElseIf TypeOf (ret) Is String Then
                 MsgBox(ret, MsgBoxStyle.Exclamation)
                 bSuc = False
+            Else
+                MsgBox("Save Password Error", MsgBoxStyle.Exclamation)
+                bSuc = False
             End If
         End If
         mdWait(False)

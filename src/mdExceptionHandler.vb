@@ -14,7 +14,8 @@ Module mdExceptionHandler
 
     Public Sub mdLogException(ByVal ex As Exception, Optional ByVal bMsgBox As Boolean = False, Optional ByVal bExit As Boolean = False, Optional ByVal szLogMsg As String = "")
         clsCommon.LogException(ex.Message & ", " & szLogMsg, ex)
-        MsgBox(ex.Message & ", " & szLogMsg, MsgBoxStyle.Critical)
+        If bMsgBox Then MsgBox(ex.Message & ", " & szLogMsg, MsgBoxStyle.Critical)
+        If bExit Then Application.Exit()
     End Sub
 
 End Module

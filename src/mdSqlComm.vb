@@ -81,11 +81,11 @@ Module mdSqlComm
 
             Cmd.CommandTimeout = CInt(mdVal(mdRegGetLocalMachineString("SQLExecTimeout", "210")))
 
-            subDBExecString()
+            Dim Ret As Boolean = subDBExecString()
 
             mdSQLCloseConnection()
 
-            Return True
+            Return Ret
 
 
         Catch ex As Exception
@@ -174,20 +174,22 @@ Module mdSqlComm
 
         Cmd.CommandTimeout = CInt(mdVal(mdRegGetLocalMachineString("SQLExecTimeout", "210")))
         B = subSQLReader(Reader)
-        If B Then
-            Do While Reader.Read()
-                If Reader.IsDBNull(0) Then
-                    RetVal = Nothing
-                Else
-                    vRetVal = Reader.GetValue(0)
-                    RetVal = vRetVal
-                End If
-            Loop
-            Reader.Close()
+        Try
+            If B Then
+                Do While Reader.Read()
+                    If Reader.IsDBNull(0) Then
+                        RetVal = Nothing
+                    Else
+                        vRetVal = Reader.GetValue(0)
+                        RetVal = vRetVal
+                    End If
+                Loop
+                Reader.Close()
 
-        End If
-
-        mdSQLCloseConnection()
+            End If
+        Finally
+            mdSQLCloseConnection()
+        End Try
         Return RetVal
 
     End Function
@@ -210,6 +212,7 @@ Module mdSqlComm
             Try
                 Conn = New SqlClient.SqlConnection(mdGetSQLConnectString)
             Catch ex As Exception
+                Throw New Exception("mdSQLGetSQLCmd", ex)
             End Try
         End If
 
@@ -225,9 +228,10 @@ Module mdSqlComm
 
     Public Sub mdSQLExecSQLCmd(ByRef SQLCmd As System.Data.SqlClient.SqlCommand)
         Conn.Open()
-        Cmd.ExecuteNonQuery()
+        SQLCmd.ExecuteNonQuery()
         Conn.Close()
         Conn = Nothing
+        Cmd = Nothing
     End Sub
     Public Function mdSQLTestConn(Optional ByVal nWaitSecond As Integer = 1) As Boolean
         Dim mConnected As Boolean = False

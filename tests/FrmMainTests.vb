@@ -78,7 +78,8 @@ Public Class FrmMainTests
     End Function
 
     ' An empty or mismatched password is refused with its message; the placeholder saves
-    ' nothing; a new password is saved, and logon then takes it and refuses the old one.
+    ' nothing; a save that the database refuses is reported; a new password is saved, and logon
+    ' then takes it and refuses the old one.
     <Fact>
     Public Sub ChangePasswordSavesOnlyAValidNewPassword()
         Using frm As New frmMain
@@ -91,6 +92,13 @@ Public Class FrmMainTests
             Assert.Empty(ChangePassword(frm, Nothing, Nothing, bSaved))
             Assert.True(bSaved)
             Assert.Empty(LogonMain(frm, "admin", "admin"))
+            Exec("ALTER TABLE TCodeUser RENAME COLUMN usrPw TO usrPwOld")
+            Try
+                Assert.Equal({"Save Password Error"}, ChangePassword(frm, "secret1", "secret1", bSaved))
+                Assert.False(bSaved)
+            Finally
+                Exec("ALTER TABLE TCodeUser RENAME COLUMN usrPwOld TO usrPw")
+            End Try
 
             Try
                 Assert.Empty(ChangePassword(frm, " secret1 ", "secret1", bSaved))

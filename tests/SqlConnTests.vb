@@ -40,6 +40,24 @@ Public Class SqlConnTests
         End Using
     End Sub
 
+    ' mdSqlComm's commands run one after another, and a failed statement gives False.
+    <Fact>
+    Public Sub ModuleCommandsRunInTurn()
+        Try
+            For Each nId As Integer In {7, 8}
+                Dim cmd As SqlClient.SqlCommand = mdSQLGetSQLCmd("INSERT INTO TPntInfo (piid, piType) VALUES (@id, 0)")
+                cmd.Parameters.AddWithValue("@id", nId)
+                mdSQLExecSQLCmd(cmd)
+            Next
+            Assert.Equal(2, mdSQLTransEndRet("SELECT count(*) FROM TPntInfo"))
+            Dim bRet As Boolean = True
+            Assert.Empty(RunModal(Sub() bRet = mdDBExecString("DELETE FROM NoSuchTable")))
+            Assert.False(bRet)
+        Finally
+            Exec("DELETE FROM TPntInfo")
+        End Try
+    End Sub
+
     ' Numbers go into SQL with a decimal point whatever the culture.
     <Fact>
     Public Sub NumbersGoIntoSqlWithADecimalPoint()
