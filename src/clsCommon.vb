@@ -240,11 +240,13 @@ Public Class clsCommon
             End If
         Catch ex As AbandonedMutexException
             bMuxOpen = True
+            IO.File.AppendAllText(szFile, value)
         Catch ex As Exception
         Finally
             If bMuxOpen Then
                 mu.ReleaseMutex()
             End If
+            mu.Dispose()
         End Try
 
     End Sub
