@@ -77,14 +77,10 @@ Public Class clsCommon
     ''' The output is Base64 text.
     ''' </summary>
     Public Shared Function ByteArrayToString(ByVal buffer() As Byte) As String
-        Dim str As String
-
         ' An empty array gives Nothing rather than an empty string.
         If buffer.Length = 0 Then Return Nothing
 
-        str = Convert.ToBase64String(buffer)
-
-        Return (str)
+        Return Convert.ToBase64String(buffer)
     End Function
 
     Public Shared Function GetProjTitle() As String
@@ -265,9 +261,7 @@ Public Class clsCommon
     End Function
 
     Public Shared Function GetWorkFolder() As String
-        Dim szWorkPath = mdRegistry.mdRegGetLocalMachineString("WorkFolder", "")
-        If szWorkPath = "" Then Return ""
-        Return szWorkPath
+        Return mdRegistry.mdRegGetLocalMachineString("WorkFolder", "")
     End Function
     Public Shared Function GetTmpFolder() As String
         Dim szWorkPath = mdRegistry.mdRegGetLocalMachineString("WorkFolder", "")
@@ -295,14 +289,12 @@ Public Class clsCommon
 
         ' Example: millisecond 255 and minute 30 give "~tFF1E.tmp" in the work folder.
         szTmpFile = szTmpPath & "~t" & szTmp & Hex(dtNow.Minute) & ".tmp"
-        GetTmpFileName = szTmpFile
         Return (szTmpFile)
     End Function
 
     Public Shared Function Data_Asc_Hex(ByVal Data As String) As String
         Dim FirstData As String
         Dim Buffer As String
-        Dim str As String
 
         Buffer = ""
         ' Each character becomes its Asc code in hex, preceded by a space: "AB" gives " 41 42".
@@ -312,8 +304,7 @@ Public Class clsCommon
             Data = Data.Substring(1, Data.Length - 1)
             Buffer = Buffer + " " & FirstData
         Loop
-        str = Buffer
-        Return str
+        Return Buffer
     End Function
 
     ''' <summary>

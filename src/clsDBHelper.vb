@@ -113,7 +113,7 @@ Public Class clsSQLConn : Implements IDisposable
 
     Private Function subExecString() As Boolean
         Try
-            Dim n As Integer = _Cmd.ExecuteNonQuery()
+            _Cmd.ExecuteNonQuery()
         Catch ex As Exception
             clsCommon.LogException("SQL: " & _Cmd.CommandText, ex)
             Throw New Exception("subExecString", ex)
@@ -153,12 +153,6 @@ Public Class clsSQLConn : Implements IDisposable
         End Try
     End Function
     Private Function subFillData(ByRef DataFill As Object, ByVal srcTable As String) As Boolean
-        Dim b As Boolean = True
-
-
-        If TypeName(DataFill) = "DataTable" Then
-        End If
-
         Try
             If srcTable Is Nothing Then
                 Adapter.Fill(DataFill)
@@ -170,10 +164,7 @@ Public Class clsSQLConn : Implements IDisposable
             Throw New Exception("FillData", ex)
         End Try
 
-        If TypeName(DataFill) = "DataTable" Then
-        End If
-
-        Return b
+        Return True
     End Function
 
     Public Function ExecuteScalar(ByVal SQL As String) As Object
@@ -462,15 +453,15 @@ Friend Module mdDBUtil
     Public Sub mdDBInstString(ByRef sqlField As StringBuilder, ByRef sqlValue As StringBuilder, ByVal szField As String, ByVal Value As Object, Optional ByRef sqlSet As StringBuilder = Nothing, Optional ByVal bTSqlKey As Boolean = False)  'order of these parameters matter as u can't specify value for 3rd and not first two.
         'Used heavily during large merges, string concats were chewing up resources, so moved to string builders
 
-        If CType(sqlValue.ToString(), String) <> ("") Then
+        If sqlValue.ToString() <> "" Then
             sqlValue.Append(",")
         End If
 
-        If CType(sqlField.ToString(), String) <> ("") Then
+        If sqlField.ToString() <> "" Then
             sqlField.Append(",")
         End If
 
-        If sqlSet IsNot Nothing AndAlso Not sqlSet.ToString() = ("") Then
+        If sqlSet IsNot Nothing AndAlso sqlSet.ToString() <> "" Then
             sqlSet = sqlSet.Append(",")
         End If
 

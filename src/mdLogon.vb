@@ -9,9 +9,7 @@ Module mdLogon
         Dim bFilled As Boolean
         Dim dt As New DataTable
         Dim bResult As Boolean = False
-        Dim szPWEnc As String = ""
-
-        szPWEnc = clsKeyCode.GetPasswordEncrypt(szPassword)
+        Dim szPWEnc As String = clsKeyCode.GetPasswordEncrypt(szPassword)
 
         Dim szSql As String = "Select usrid,usrLoginName,usrComp from TCodeUser where " &
             "usrLoginName='" & Replace(szUserName, "'", "''") & "' and usrPw='" & szPWEnc & "'"
@@ -19,13 +17,12 @@ Module mdLogon
             bFilled = mdSqlComm.mdSQLFillData(szSql, dt, Nothing)
         Catch ex As Exception
             MsgBox("Internet Error : " & ex.Message, MsgBoxStyle.Critical)
-            bResult = False
-            Return bResult
+            Return False
         End Try
 
         If Not bFilled Then Return False
         If dt.Rows.Count > 0 Then
-            mdConst.glUsrid = CInt(CStr(dt.Rows(0)("usrid")))
+            mdConst.glUsrid = CInt(dt.Rows(0)("usrid"))
             mdConst.glUsrName = CStr(dt.Rows(0)("usrLoginName"))
             mdConst.glUsrCom = CStr(dt.Rows(0)("usrComp"))
             bResult = True

@@ -96,10 +96,8 @@ Module mdSqlComm
 
     Private Function subDBExecString() As Boolean
 
-        Dim NumRowAff As Integer
-
         Try
-            NumRowAff = Cmd.ExecuteNonQuery()
+            Cmd.ExecuteNonQuery()
         Catch ex As Exception
             mdLogException(ex, False, False, "SQL: " & Cmd.CommandText)
             Return False
@@ -144,7 +142,6 @@ Module mdSqlComm
 
     Private Function subSQLFillData(ByRef DataFill As Object, Optional ByVal srcTableName As String = Nothing) As Boolean
 
-        Dim Ret As Boolean = True
         Try
             If srcTableName Is Nothing Then
                 Adapter.Fill(DataFill)
@@ -156,13 +153,12 @@ Module mdSqlComm
             Return False
         End Try
 
-        Return Ret
+        Return True
     End Function
 
     Public Function mdSQLTransEndRet(ByRef SQL As String) As Object
         Dim B As Boolean
         Dim RetVal As Object = Nothing
-        Dim vRetVal As Object
         Dim Reader As SqlClient.SqlDataReader = Nothing
         If Not mdSQLOpenConnection() Then Return Nothing
 
@@ -180,8 +176,7 @@ Module mdSqlComm
                     If Reader.IsDBNull(0) Then
                         RetVal = Nothing
                     Else
-                        vRetVal = Reader.GetValue(0)
-                        RetVal = vRetVal
+                        RetVal = Reader.GetValue(0)
                     End If
                 Loop
                 Reader.Close()
@@ -216,8 +211,6 @@ Module mdSqlComm
             End Try
         End If
 
-        If Conn.State = ConnectionState.Open Then
-        End If
         If Cmd Is Nothing Then
             Cmd = New System.Data.SqlClient.SqlCommand(SQL, Conn)
         Else
