@@ -117,10 +117,10 @@ Module mdRegistry
         Dim KEY As RegistryKey
         KEY = Registry.LocalMachine.OpenSubKey(mdRegGetPath & "\\" & szSubkey, False)
         If Not KEY Is Nothing Then
-            Dim sz As Integer
-            sz = CInt(KEY.GetValue(szName, nDefault))
+            Dim n As Integer
+            n = CInt(KEY.GetValue(szName, nDefault))
             KEY.Close()
-            Return (sz)
+            Return (n)
         End If
         Return (CInt(nDefault))
 

@@ -123,25 +123,25 @@ Module mdUtil
     ''' </summary>
     Private Sub subGetVal(ByRef str As String)
         Dim i As Integer
-        Dim iChr As Char
+        Dim ch As Char
         Dim NewStr As String
         Dim iPCnt As Integer
 
         NewStr = ""
         iPCnt = 0
         For i = 0 To str.Length - 1
-            iChr = str(i)
-            If iChr = "." Then
+            ch = str(i)
+            If ch = "." Then
                 If iPCnt = 0 Then
                     iPCnt += 1
-                    NewStr = NewStr & iChr
+                    NewStr = NewStr & ch
                 End If
-            ElseIf iChr = "-" Then
+            ElseIf ch = "-" Then
                 If NewStr = "" Then
-                    NewStr = NewStr & iChr
+                    NewStr = NewStr & ch
                 End If
-            ElseIf Char.IsNumber(iChr) Then
-                NewStr = NewStr & iChr
+            ElseIf Char.IsNumber(ch) Then
+                NewStr = NewStr & ch
             End If
         Next
         ' A sign or point with no digits becomes "0" so the later numeric conversion has a number
